@@ -1,0 +1,3 @@
+Public Class DataGridViewPlus
+    Inherits DataGridView
+End Class
