@@ -123,7 +123,7 @@ Module SerialIO
         intLen = Len(strTx)
 
         '前回の受信データが残っている可能性があるため受信バッファのクリアを行う
-        strRx = port.ReadExisting()
+        If port.BytesToRead > 0 Then strRx = port.ReadExisting()
         '送信
         port.Write(strTx)
 
@@ -144,7 +144,7 @@ Module SerialIO
             Application.DoEvents()
 
             '受信データを追加する
-            strRx = strRx + port.ReadExisting()
+            If port.BytesToRead > 0 Then strRx = strRx + port.ReadExisting()
 
             ' Stops early once two CR LF pairs are buffered; a single-line reply waits for the
             ' full timeout.

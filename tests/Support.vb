@@ -69,3 +69,48 @@ Public MustInherit Class FormTest
         Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ext)
     End Function
 End Class
+
+''' <summary>
+''' Starts the stand-in receiver (stubs/Receiver) on a memory image and points SerialIO at it.
+''' </summary>
+Public Class StandIn
+    Implements IDisposable
+
+    Public ReadOnly Image As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".bin")
+    Public ReadOnly Log As New StringBuilder
+    Private ReadOnly proc As Process
+
+    Public Sub New(Optional mem As Byte() = Nothing)
+        If mem IsNot Nothing Then File.WriteAllBytes(Image, mem)
+        Dim link As String = Path.Combine(Path.GetTempPath(), "dpm60win-tests-tty")
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Receiver.exe")
+        Dim ready As New Threading.ManualResetEventSlim
+        proc = New Process With {.StartInfo = New ProcessStartInfo("mono", $"""{exe}"" ""{Image}"" ""{link}""") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}}
+        AddHandler proc.OutputDataReceived,
+            Sub(s, e)
+                SyncLock Log
+                    Log.AppendLine(e.Data)
+                End SyncLock
+                If e.Data IsNot Nothing AndAlso e.Data.StartsWith("READY") Then ready.Set()
+            End Sub
+        proc.Start()
+        proc.BeginOutputReadLine()
+        Assert.True(ready.Wait(30000), "the stand-in receiver did not start")
+        SerialIO.COMM = link
+    End Sub
+
+    ''' <summary>Sends a signal (STOP, CONT) to the stand-in.</summary>
+    Public Sub Signal(name As String)
+        Process.Start("kill", "-" & name & " " & proc.Id).WaitForExit()
+    End Sub
+
+    Public Function Memory() As Byte()
+        Return File.ReadAllBytes(Image)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        proc.Kill()
+        proc.WaitForExit()
+    End Sub
+End Class
