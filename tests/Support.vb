@@ -56,7 +56,7 @@ Public MustInherit Class FormTest
 
     ''' <summary>The eight cells of a row, Nothing read as "".</summary>
     Protected Function Row(ch As Integer) As String()
-        Return Enumerable.Range(0, 8).Select(Function(c) CStr(f.dgv(c, ch).Value)).Select(Function(v) If(v, "")).ToArray()
+        Return Enumerable.Range(0, 8).Select(Function(c) If(CStr(f.dgv(c, ch).Value), "")).ToArray()
     End Function
 
     Protected Sub SetRow(ch As Integer, ParamArray cells As String())

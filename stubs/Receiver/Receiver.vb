@@ -54,7 +54,7 @@ Module Receiver
             Next
         End If
         image = New FileStream(args(0), FileMode.OpenOrCreate, FileAccess.ReadWrite)
-        Store(0, mem.Length)
+        If image.Length = 0 Then Store(0, mem.Length)
 
         master = posix_openpt(O_RDWR Or O_NOCTTY)
         If master < 0 OrElse grantpt(master) <> 0 OrElse unlockpt(master) <> 0 Then
