@@ -436,8 +436,11 @@ SUCCESS_EXIT:
             ok_ng = True
         Else
             dgv.Item(0, ch).Value = ""
-            ' An out-of-range frequency replaces the whole record with the default. Mode, step and
-            ' offset below are then decoded from strChDef, and the row counts as empty on write.
+            dgv.Item(1, ch).Value = ""
+            dgv.Item(2, ch).Value = ""
+            ' An out-of-range frequency replaces the whole record with the default. Name and offset
+            ' are cleared, mode and step below are decoded from strChDef, and the row counts as
+            ' empty on write.
             st = strChDef   '全てのステータス(キャラクタ/オフセット値/TXモード/ステップ/オフセット周波数)をデフォルトに修正
             ok_ng = False
         End If

@@ -311,7 +311,8 @@ Public Class RX113_CPU
             Do
 
                 If SerialIO.SioSendBinData(cmd, rcv, 1032, 4, 1000) = False Then
-                    Exit Do
+                    blRes = False
+                    GoTo L1
                 End If
 
                 ' Every reply must echo command bytes 2 and 3 followed by CR LF. The erase and end

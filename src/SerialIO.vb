@@ -261,6 +261,7 @@ Module SerialIO
                 tm.Enabled = False
             End If
         Loop
+        If intRxRet < intRxNum Then Return False
 
         If ECHO Then
             'エコーあり

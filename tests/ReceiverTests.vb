@@ -22,6 +22,7 @@ Public Class ReceiverTests
         Dim mem = Blank()
         PutChannel(mem, 1, RuleTests.Record)
         PutChannel(mem, 998, "4086A408" & "130400" & Mid(RuleTests.Record, 15, 72) & "63616C6C" & New String("0"c, 162))
+        SetRow(2, "145.000000", "old", "-5")
         Using New StandIn(mem)
             Assert.Empty(Answering(Sub() f.btRead.PerformClick()))
         End Using
@@ -100,6 +101,19 @@ Public Class ReceiverTests
         Using r As New StandIn(mem)
             Assert.True(cpu.FlashMacro(False, New TextBox(), New ProgressBar()))
             Assert.Equal(expected, r.Memory().Skip(&H80000))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FlashFailsWhenTheReceiverStopsAnswering()
+        Dim cpu As New RX113_CPU()
+        Assert.True(cpu.OpenBinFile(S3File(&HFFFC0300, {1, 2})))
+        Dim rcv(3) As Byte
+        Using r As New StandIn()
+            r.Signal("STOP")
+            Assert.False(SerialIO.SioSendBinData(New Byte(1031) {}, rcv, 1032, 4, 100))
+            Assert.False(CBool(Run(cpu, "FlashProgram", New TextBox(), New ProgressBar())))
+            r.Signal("CONT")
         End Using
     End Sub
 
