@@ -40,7 +40,7 @@ Partial Class Form1
         Me.bt00 = New System.Windows.Forms.Button()
         Me.txt2 = New System.Windows.Forms.TextBox()
         Me.Label1 = New System.Windows.Forms.Label()
-        Me.dgv = New DataGridViewPlus()
+        Me.dgv = New System.Windows.Forms.DataGridView()
         Me.freq = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.mname = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.shift = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -316,7 +316,7 @@ Partial Class Form1
     Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
     Friend WithEvents bt00 As System.Windows.Forms.Button
     Friend WithEvents txt2 As System.Windows.Forms.TextBox
-    Friend WithEvents dgv As DataGridViewPlus
+    Friend WithEvents dgv As System.Windows.Forms.DataGridView
     Friend WithEvents freq As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents mname As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents shift As System.Windows.Forms.DataGridViewTextBoxColumn

@@ -1,3 +1,0 @@
-Public Class DataGridViewPlus
-    Inherits DataGridView
-End Class
