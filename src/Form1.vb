@@ -431,13 +431,13 @@ SUCCESS_EXIT:
         ok_ng = False
         '範囲チェック(周波数がおかしい場合は全てをデフォルトに修正）
         If (CheckFreqRange(dat1) = 0) Then
-            dgv.Item(0, ch).Value = (dat1 / 1000000) _
+            dgv.Item(cell.freq, ch).Value = (dat1 / 1000000) _
                                              .ToString("F6")
             ok_ng = True
         Else
-            dgv.Item(0, ch).Value = ""
-            dgv.Item(1, ch).Value = ""
-            dgv.Item(2, ch).Value = ""
+            dgv.Item(cell.freq, ch).Value = ""
+            dgv.Item(cell.name, ch).Value = ""
+            dgv.Item(cell.shift, ch).Value = ""
             ' An out-of-range frequency replaces the whole record with the default. Name and offset
             ' are cleared, mode and step below are decoded from strChDef, and the row counts as
             ' empty on write.
@@ -452,18 +452,18 @@ SUCCESS_EXIT:
             dat1 = Val("&H" & Mid(st, 151, 2) & Mid(st, 149, 2) & Mid(st, 147, 2) & Mid(st, 145, 2))
 
             If dat1 = 0 Then
-                dgv.Item(2, ch).Value = ""
+                dgv.Item(cell.shift, ch).Value = ""
             ElseIf dat1 >= -99000000 And dat1 <= 99000000 Then
-                dgv.Item(2, ch).Value = (dat1 / 1000000) _
+                dgv.Item(cell.shift, ch).Value = (dat1 / 1000000) _
                                                 .ToString("F6")
             Else
-                dgv.Item(2, ch).Value = ""
+                dgv.Item(cell.shift, ch).Value = ""
 
             End If
 
             'キャラクタ
             dd = ExpandHex2characters(Mid(st, 87, 58))
-            dgv.Item(1, ch).Value = dd
+            dgv.Item(cell.name, ch).Value = dd
 
 
         End If
@@ -479,7 +479,7 @@ SUCCESS_EXIT:
         Else
             dat1 = "&H" & Mid(strChDef, 9, 2)
         End If
-        dgv.Item(5, ch).Value = arMode(dat1)
+        dgv.Item(cell.mode, ch).Value = arMode(dat1)
 
         'ステップ
         dat1 = "&H" & Mid(st, 11, 2)
@@ -488,7 +488,7 @@ SUCCESS_EXIT:
         Else
             dat1 = "&H" & Mid(strChDef, 11, 2)
         End If
-        dgv.Item(7, ch).Value = arStep(dat1)
+        dgv.Item(cell.fStep, ch).Value = arStep(dat1)
 
         'オフセット周波数
         dat1 = "&H" & Mid(st, 13, 2)
@@ -497,7 +497,7 @@ SUCCESS_EXIT:
         Else
             dat1 = "&H" & Mid(strChDef, 13, 2)
         End If
-        dgv.Item(6, ch).Value = arOffOn(dat1)
+        dgv.Item(cell.offsetStep, ch).Value = arOffOn(dat1)
 
         ' The position is shown only when the flag is "01"; MakeChData sets it only when both
         ' cells are filled and valid.
@@ -506,38 +506,38 @@ SUCCESS_EXIT:
             'LAT
             dat1 = Val("&H" & Mid(st, 23, 2) & Mid(st, 21, 2) & Mid(st, 19, 2) & Mid(st, 17, 2))
             If dat1 = 0 Then
-                dgv.Item(3, ch).Value = "0.000000"
+                dgv.Item(cell.lat, ch).Value = "0.000000"
             ElseIf dat1 >= -90000000 And dat1 <= 90000000 Then
                 If dat1 < 0 Then
-                    dgv.Item(3, ch).Value = "S" & (-dat1 / 1000000) _
+                    dgv.Item(cell.lat, ch).Value = "S" & (-dat1 / 1000000) _
                                         .ToString("F6")
                 Else
-                    dgv.Item(3, ch).Value = "N" & (dat1 / 1000000) _
+                    dgv.Item(cell.lat, ch).Value = "N" & (dat1 / 1000000) _
                                                     .ToString("F6")
                 End If
             Else
-                dgv.Item(3, ch).Value = ""
+                dgv.Item(cell.lat, ch).Value = ""
             End If
 
             'LON
             dat1 = Val("&H" & Mid(st, 31, 2) & Mid(st, 29, 2) & Mid(st, 27, 2) & Mid(st, 25, 2))
             If dat1 = 0 Then
-                dgv.Item(4, ch).Value = "0.000000"
+                dgv.Item(cell.lon, ch).Value = "0.000000"
             ElseIf dat1 >= -180000000 And dat1 <= 180000000 Then
                 If dat1 < 0 Then
-                    dgv.Item(4, ch).Value = "W" & (-dat1 / 1000000) _
+                    dgv.Item(cell.lon, ch).Value = "W" & (-dat1 / 1000000) _
                                         .ToString("F6")
                 Else
-                    dgv.Item(4, ch).Value = "E" & (dat1 / 1000000) _
+                    dgv.Item(cell.lon, ch).Value = "E" & (dat1 / 1000000) _
                                         .ToString("F6")
                 End If
             Else
-                dgv.Item(4, ch).Value = ""
+                dgv.Item(cell.lon, ch).Value = ""
             End If
 
         Else
-            dgv.Item(3, ch).Value = ""
-            dgv.Item(4, ch).Value = ""
+            dgv.Item(cell.lat, ch).Value = ""
+            dgv.Item(cell.lon, ch).Value = ""
         End If
 
     End Sub
@@ -581,12 +581,12 @@ SUCCESS_EXIT:
 
         'ここでチェック
         '周波数
-        If dgv.Item(0, ch).Value = "" Then
+        If dgv.Item(cell.freq, ch).Value = "" Then
             MakeChData = "EMPTY:" & ch.ToString("D3")
             Exit Function       '周波数がなければすべてスキップ
         Else
 
-            tmp = dgv.Item(0, ch).Value
+            tmp = dgv.Item(cell.freq, ch).Value
 
             ' Only 2–3 integer digits are allowed, so the value stays below 1000 MHz and still
             ' fits an Integer after scaling to Hz.
@@ -610,16 +610,16 @@ SUCCESS_EXIT:
         If write_ok = True Then
             Mid(chData, 1, 8) = tmp
         Else
-            MakeChData = "NG:" & ch.ToString("D3") & "_" & "0"   '"周波数範囲除外 "
+            MakeChData = "NG:" & ch.ToString("D3") & "_" & cell.freq   '"周波数範囲除外 "
             '範囲不正(憶測)
             Exit Function
         End If
 
         'オフセット周波数
-        If dgv.Item(2, ch).Value = "" Then
+        If dgv.Item(cell.shift, ch).Value = "" Then
             Mid(chData, 1 + 144, 8) = "00000000"
         Else
-            tmp = dgv.Item(2, ch).Value
+            tmp = dgv.Item(cell.shift, ch).Value
             ' A negative offset is written in two's complement. For example, -5 MHz gives
             ' "FFB3B4C0", stored as "C0B4B3FF".
             If System.Text.RegularExpressions.Regex.IsMatch(tmp, "^-?\d{1,2}\.?$") Or
@@ -638,20 +638,20 @@ SUCCESS_EXIT:
             If write_ok = True Then
                 Mid(chData, 1 + 144, 8) = tmp
             Else
-                MakeChData = "NG:" & ch.ToString("D3") & "_" & "2"   '"オフセット範囲除外
+                MakeChData = "NG:" & ch.ToString("D3") & "_" & cell.shift   '"オフセット範囲除外
                 '範囲不正(憶測)
                 Exit Function
             End If
         End If
 
         'chara1
-        tmp = MakeCharacters2hex(dgv.Item(1, ch).Value)
+        tmp = MakeCharacters2hex(dgv.Item(cell.name, ch).Value)
         Mid(chData, 1 + 86, 58) = tmp    '半角(ダメレベルのチェック無し
 
 
         Dim i As Integer
         For i = 0 To arMode.Length - 1
-            If dgv.Item(5, ch).Value = arMode(i) Then Exit For
+            If dgv.Item(cell.mode, ch).Value = arMode(i) Then Exit For
         Next
 
 
@@ -668,31 +668,31 @@ SUCCESS_EXIT:
             End If
             Mid(chData, 1 + 8, 2) = i.ToString("X2")
         Else
-            MakeChData = "NG:" & ch.ToString("D3") & "_" & "5"   'モード
+            MakeChData = "NG:" & ch.ToString("D3") & "_" & cell.mode   'モード
             '範囲不正(憶測)
             Exit Function
         End If
 
         'Step スルー
         For i = 0 To arStep.Length - 1
-            If dgv.Item(7, ch).Value = arStep(i) Then Exit For
+            If dgv.Item(cell.fStep, ch).Value = arStep(i) Then Exit For
         Next
         If (i < arStep.Length) Then
             Mid(chData, 1 + 10, 2) = i.ToString("X2")
         Else
-            MakeChData = "NG:" & ch.ToString("D3") & "_" & "7"    'ステップ
+            MakeChData = "NG:" & ch.ToString("D3") & "_" & cell.fStep    'ステップ
             '範囲不正(憶測)
             Exit Function
         End If
 
         'DUP スルー
         For i = 0 To arOffOn.Length - 1
-            If dgv.Item(6, ch).Value = arOffOn(i) Then Exit For
+            If dgv.Item(cell.offsetStep, ch).Value = arOffOn(i) Then Exit For
         Next
         If (i < arOffOn.Length) Then
             Mid(chData, 1 + 12, 2) = i.ToString("X2")
         Else
-            MakeChData = "NG:" & ch.ToString("D3") & "_" & "6"     'オフセット
+            MakeChData = "NG:" & ch.ToString("D3") & "_" & cell.offsetStep     'オフセット
             '範囲不正(憶測)
             Exit Function
         End If
@@ -702,11 +702,11 @@ SUCCESS_EXIT:
         Mid(chData, 1 + 14, 2) = "00"   'Lock out スルー
 
 
-        If dgv.Item(3, ch).Value = "" Or dgv.Item(4, ch).Value = "" Then
+        If dgv.Item(cell.lat, ch).Value = "" Or dgv.Item(cell.lon, ch).Value = "" Then
             'LAT LON スルー
         Else
             'LAT
-            tmp = dgv.Item(3, ch).Value
+            tmp = dgv.Item(cell.lat, ch).Value
 
             ' Any form of zero, such as "0", "0." or "0.000", is stored as 00000000.
             If System.Text.RegularExpressions.Regex.IsMatch(tmp, "^0\.?0*$") Then
@@ -738,13 +738,13 @@ SUCCESS_EXIT:
             If write_ok = True Then
                 Mid(chData, 1 + 16, 8) = tmp
             Else
-                MakeChData = "NG:" & ch.ToString("D3") & "_" & "3"   '"LAT範囲除外
+                MakeChData = "NG:" & ch.ToString("D3") & "_" & cell.lat   '"LAT範囲除外
                 '範囲不正(憶測)
                 Exit Function
             End If
 
             'LON
-            tmp = dgv.Item(4, ch).Value
+            tmp = dgv.Item(cell.lon, ch).Value
 
             If System.Text.RegularExpressions.Regex.IsMatch(tmp, "^0\.?0*$") Then
                 tmp = "00000000"
@@ -772,7 +772,7 @@ SUCCESS_EXIT:
             If write_ok = True Then
                 Mid(chData, 1 + 24, 8) = tmp
             Else
-                MakeChData = "NG:" & ch.ToString("D3") & "_" & "4"   '"LON範囲除外"
+                MakeChData = "NG:" & ch.ToString("D3") & "_" & cell.lon   '"LON範囲除外"
                 '範囲不正(憶測)
                 Exit Function
             End If
@@ -914,14 +914,14 @@ SUCCESS_EXIT:
     Private Function MakeSaveChData(ch As Integer) As String
         Dim S As String
 
-        S = dgv.Item(0, ch).Value & ","
-        S = S & dgv.Item(1, ch).Value & ","
-        S = S & dgv.Item(2, ch).Value & ","
-        S = S & dgv.Item(3, ch).Value & ","
-        S = S & dgv.Item(4, ch).Value & ","
-        S = S & dgv.Item(5, ch).Value & ","
-        S = S & dgv.Item(6, ch).Value & ","
-        S = S & dgv.Item(7, ch).Value & ","
+        S = dgv.Item(cell.freq, ch).Value & ","
+        S = S & dgv.Item(cell.name, ch).Value & ","
+        S = S & dgv.Item(cell.shift, ch).Value & ","
+        S = S & dgv.Item(cell.lat, ch).Value & ","
+        S = S & dgv.Item(cell.lon, ch).Value & ","
+        S = S & dgv.Item(cell.mode, ch).Value & ","
+        S = S & dgv.Item(cell.offsetStep, ch).Value & ","
+        S = S & dgv.Item(cell.fStep, ch).Value & ","
         MakeSaveChData = S
     End Function
 
