@@ -933,7 +933,7 @@ SUCCESS_EXIT:
     ''' Rebuilds the port list on each click and keeps the current choice if that port is still
     ''' listed.
     ''' </summary>
-    Private Sub cmbComm1_MouseDown(sender As Object, e As MouseEventArgs) Handles cmbCom.MouseDown
+    Private Sub cmbCom_MouseDown(sender As Object, e As MouseEventArgs) Handles cmbCom.MouseDown
         Dim strName As String
         Dim tmp As ComboBox
 
@@ -966,7 +966,7 @@ SUCCESS_EXIT:
         Model.ShowDialog()
     End Sub
 
-    Private Sub GridCellEnter1(sender As Object, e As DataGridViewCellEventArgs) Handles dgv.CellEnter
+    Private Sub dgv_CellEnter(sender As Object, e As DataGridViewCellEventArgs) Handles dgv.CellEnter
 
 
         If (sender.Columns(e.ColumnIndex).Name <> "mode" And
@@ -999,7 +999,7 @@ SUCCESS_EXIT:
     Private Sub dgv_MouseUp(sender As Object, e As MouseEventArgs) Handles dgv.MouseUp
     End Sub
 
-    Private Sub DataGridView1_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles dgv.EditingControlShowing
+    Private Sub dgv_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles dgv.EditingControlShowing
 
         Dim comboBox As DataGridViewComboBoxEditingControl =
                 TryCast(e.Control, DataGridViewComboBoxEditingControl)
