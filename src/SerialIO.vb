@@ -97,16 +97,11 @@ Module SerialIO
     '第2引数：intTimeOut　タイムアウト時間(msec)
     Public Function SioSendData(ByVal strTx As String, ByVal intTimeOut As Integer) As String
 
-        Dim strRet As String    '関数戻り値用
         Dim strRx As String     '受信文字列
         Dim intLen As Integer   '送信文字列長
-        Dim bSioOpen As Boolean
-
-        'シリアルポートをオープンする
-        bSioOpen = SioOpen()
 
         'シリアルポートのオープンに失敗した場合
-        If bSioOpen = False Then
+        If SioOpen() = False Then
             'エラー終了
             Return ""
         End If
@@ -187,52 +182,47 @@ Module SerialIO
         '制御文字の削除
         strRx = System.Text.RegularExpressions.Regex.Replace(strRx, "\x0d\x0a", "")
         ' Every CR LF pair is removed, joining multi-line replies; a lone CR or LF is kept.
-        strRet = strRx
 
         '終了
-        Return strRet
+        Return strRx
 
     End Function
 
     '関数名：SioSendBinData
     '機能  ：主にAPCとの２進データの送受信を行う
-    '戻り値：True:正常終了　Flase:異常終了
+    '戻り値：True:正常終了　False:異常終了
     '第1引数:byte(pTxBuff)を指定。
     '第2引数:byte(pRxBuff())を指定。
     '第3引数:送信バイト数
     '第4引数:受信データのバイト数
     '第5引数:受信タイムアウト
-    Public Function SioSendBinData(ByVal TxBuff() As Byte, ByRef RxBuff() As Byte, ByVal intTxCount As Integer, ByVal intRxCont As Integer, ByVal intTimeOut As Integer) As Boolean
+    Public Function SioSendBinData(ByVal TxBuff() As Byte, ByRef RxBuff() As Byte, ByVal intTxCount As Integer, ByVal intRxCount As Integer, ByVal intTimeOut As Integer) As Boolean
 
         Dim intRxRet As Integer  '受信データの数
         Dim intRxNum As Integer  '一時保存用
         Dim i As Integer         '汎用カウンタ
         Dim bRx() As Byte        '一時使用用データ領域
-        Dim PortStaus As Boolean
 
 
         '関数戻り値の初期化
-        For i = 0 To intRxCont - 1
-            ' RxBuff must already hold at least intRxCont elements.
+        For i = 0 To intRxCount - 1
+            ' RxBuff must already hold at least intRxCount elements.
             RxBuff(i) = &HFE
         Next
 
-        'シリアルポートをオープンする
-        PortStaus = SioOpen()
-
         'シリアルポートのオープンに失敗した場合
-        If PortStaus = False Then
+        If SioOpen() = False Then
             'エラー終了
-            Return 0
+            Return False
         End If
 
 
         '一時使用用データ領域の大きさをセット
         If ECHO Then
             ' With ECHO, the sent bytes come back first, so the wait covers them too.
-            intRxNum = intTxCount + intRxCont
+            intRxNum = intTxCount + intRxCount
         Else
-            intRxNum = intRxCont
+            intRxNum = intRxCount
         End If
 
         'データ領域を再定義
@@ -266,13 +256,13 @@ Module SerialIO
         If ECHO Then
             'エコーあり
             'エコーバック部分の削除を行う
-            For i = 0 To intRxCont - 1
+            For i = 0 To intRxCount - 1
                 RxBuff(i) = bRx(intTxCount + i)
             Next
 
         Else
             'エコーなし
-            For i = 0 To intRxCont - 1
+            For i = 0 To intRxCount - 1
                 RxBuff(i) = bRx(i)
             Next
 
