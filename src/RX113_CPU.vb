@@ -447,7 +447,7 @@ L1:
         Next
 
         ' Only the low 8 bits of the sum are sent.
-        buff(1031) = CInt(sum) And &HFF
+        buff(1031) = sum And &HFF
 
 
     End Sub
@@ -499,7 +499,7 @@ L1:
                 sum += buff(i)
             Next
 
-            buff(1031) = CInt(sum) And &HFF
+            buff(1031) = sum And &HFF
         End If
 
         Return blWrite
@@ -530,14 +530,12 @@ L1:
             sum += buff(i)
         Next
 
-        buff(1031) = CInt(sum) And &HFF
+        buff(1031) = sum And &HFF
 
     End Sub
 
 
     Public Function OpenBinFile(ByVal strFile As String) As Boolean
-        Dim job As Boolean
-
         '読込みファイルをオープン（SJIS)
         Dim myEncoding As System.Text.Encoding
         myEncoding = GetEncoding("shift_jis")
@@ -555,16 +553,14 @@ L1:
                 ' Any line that does not start with "S" stops the load and returns False. Results
                 ' 2 and 3 mean the line was skipped, and reading continues.
                 If SetMotData(textAllLines(i)) = 1 Then
-                    job = False
-                    Exit Function
+                    Return False
                 End If
 
             Next
 
         Catch
             MessageBox.Show(Err.Description, "ERROR")
-            job = False
-            Exit Function
+            Return False
 
         End Try
 
@@ -575,9 +571,7 @@ L1:
             CheckBlank(i)
         Next
 
-        job = True
-
-        Return job
+        Return True
 
     End Function
 
@@ -590,13 +584,12 @@ L1:
 
         Dim byte_count As Long
         Dim adr_str As String = ""
-        Dim cs_str As String
         Dim dat_str As String
         Dim dat As Integer
         Dim adr As Long
 
         Dim S_TYPE As Integer = Val(Mid(strLine, 2, 1))
-        Dim adrText As String
+        Dim count_str As String
         Dim start As Long
         Dim fin As Long
 
@@ -617,8 +610,8 @@ L1:
             Return 3
         End If
 
-        adrText = Mid(strLine, 3, 2)
-        byte_count = Val("&H" & adrText)
+        count_str = Mid(strLine, 3, 2)
+        byte_count = Val("&H" & count_str)
 
         Select Case S_TYPE
             Case 1
