@@ -109,12 +109,6 @@ Public Class Form1
         TITLE_FILE_NAME = ""
         SetTitleBar()
 
-
-        'テスト
-        TITLE_FILE_NAME = ""
-
-        SetTitleBar()
-
     End Sub
 
     Private Sub dgv_CellPainting(sender As Object, e As DataGridViewCellPaintingEventArgs) Handles dgv.CellPainting
@@ -135,7 +129,7 @@ Public Class Form1
     End Sub
     Private Function MakeChAdr(baseAdr As Long, ch As Integer) As String
         Dim tmp As String
-        tmp = Hex(Val(baseAdr + &H20 * ch))
+        tmp = Hex(baseAdr + &H20 * ch)
         Do While tmp.Length < 4
             tmp = "0" & tmp
         Loop
@@ -421,7 +415,6 @@ SUCCESS_EXIT:
         '周波数
         Dim st As String
         Dim dat1 As Integer
-        Dim dd As String
         st = strCh(ch)
         ' Bytes 1–4 hold the frequency in Hz, little-endian. "007E2C1A" parses as &H1A2C7E00 =
         ' 439123456 and shows as "439.123456". An eight-digit &H value parses as a signed Integer,
@@ -462,8 +455,7 @@ SUCCESS_EXIT:
             End If
 
             'キャラクタ
-            dd = ExpandHex2characters(Mid(st, 87, 58))
-            dgv.Item(cell.name, ch).Value = dd
+            dgv.Item(cell.name, ch).Value = ExpandHex2characters(Mid(st, 87, 58))
 
 
         End If
@@ -834,20 +826,18 @@ SUCCESS_EXIT:
 
     Private Sub OpenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenToolStripMenuItem.Click
         Dim enc As Encoding = Encoding.GetEncoding("shift_jis")
-        Dim str As String
-        str = SelectOpenFile("X100 files(*.X100)|*.X100")
-        If String.IsNullOrEmpty(str) Then
+        Dim FileName As String
+        FileName = SelectOpenFile("X100 files(*.X100)|*.X100")
+        If String.IsNullOrEmpty(FileName) Then
             Exit Sub
         End If
 
-        Dim FileName As String
         Dim textLines As String()
         Dim textField As String()
         Dim i As Integer
         Dim colNo As Integer
         Dim chNo As Integer
 
-        FileName = str
         dgv.Visible = False
         Try
 
@@ -880,14 +870,11 @@ SUCCESS_EXIT:
     Private Sub SaveToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SaveToolStripMenuItem.Click
         Dim enc As Encoding = Encoding.GetEncoding("shift_jis")
 
-        Dim str As String
-        str = SelectSaveFile("X100 files(*.X100)|*.X100")
-        If String.IsNullOrEmpty(str) Then
+        Dim FileName As String
+        FileName = SelectSaveFile("X100 files(*.X100)|*.X100")
+        If String.IsNullOrEmpty(FileName) Then
             Exit Sub
         End If
-
-        Dim FileName As String
-        FileName = str
 
 
         Dim ch As Integer
