@@ -25,7 +25,7 @@ Partial Class Model
         Me.grpModel = New System.Windows.Forms.GroupBox()
         Me.rdoModelBU70D = New System.Windows.Forms.RadioButton()
         Me.rdoModelS70 = New System.Windows.Forms.RadioButton()
-        Me.btWrite = New System.Windows.Forms.Button()
+        Me.btOK = New System.Windows.Forms.Button()
         Me.grpModel.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -59,14 +59,14 @@ Partial Class Model
         Me.rdoModelS70.Text = "登録局(S70/M60)"
         Me.rdoModelS70.UseVisualStyleBackColor = True
         '
-        'btWrite
+        'btOK
         '
-        Me.btWrite.Location = New System.Drawing.Point(49, 89)
-        Me.btWrite.Name = "btWrite"
-        Me.btWrite.Size = New System.Drawing.Size(86, 23)
-        Me.btWrite.TabIndex = 60
-        Me.btWrite.Text = "OK"
-        Me.btWrite.UseVisualStyleBackColor = True
+        Me.btOK.Location = New System.Drawing.Point(49, 89)
+        Me.btOK.Name = "btOK"
+        Me.btOK.Size = New System.Drawing.Size(86, 23)
+        Me.btOK.TabIndex = 60
+        Me.btOK.Text = "OK"
+        Me.btOK.UseVisualStyleBackColor = True
         '
         'Model
         '
@@ -74,7 +74,7 @@ Partial Class Model
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(181, 129)
         Me.ControlBox = False
-        Me.Controls.Add(Me.btWrite)
+        Me.Controls.Add(Me.btOK)
         Me.Controls.Add(Me.grpModel)
         Me.Name = "Model"
         Me.Text = "Select Model"
@@ -87,5 +87,5 @@ Partial Class Model
     Friend WithEvents grpModel As System.Windows.Forms.GroupBox
     Friend WithEvents rdoModelBU70D As System.Windows.Forms.RadioButton
     Friend WithEvents rdoModelS70 As System.Windows.Forms.RadioButton
-    Friend WithEvents btWrite As System.Windows.Forms.Button
+    Friend WithEvents btOK As System.Windows.Forms.Button
 End Class

@@ -4,7 +4,7 @@ Public Class Model
     ''' <summary>
     ''' If neither option is checked, the form stays open and strModel keeps its value.
     ''' </summary>
-    Private Sub btWrite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btWrite.Click
+    Private Sub btOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btOK.Click
         If rdoModelS70.Checked Then
 
             strModel = "DJ-DPS70"

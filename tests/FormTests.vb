@@ -88,10 +88,10 @@ Public Class FormTests
         Dim stayedOpen As Boolean
         AddHandler m.Shown,
             Sub()
-                m.btWrite.PerformClick()
+                m.btOK.PerformClick()
                 stayedOpen = m.Visible
                 m.rdoModelBU70D.Checked = True
-                m.btWrite.PerformClick()
+                m.btOK.PerformClick()
             End Sub
         Module1.strModel = "none"
         Run(f, "HelpToolStripMenuItem1_Click", f, EventArgs.Empty)
